@@ -382,7 +382,7 @@ Partial Public NotInheritable Class ThisWorkbook
             If SharedCommonClass.MyApp.ActiveWorkbook.Name <> SharedCommonClass.MyBook.Name Then Exit Sub
             Dim sheet1 As Microsoft.Office.Interop.Excel.Worksheet = CType(Sh, Microsoft.Office.Interop.Excel.Worksheet)
             SharedCommonClass.DeActivatedSheetName = sheet1.Name
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(sheet1)
+            If System.Runtime.InteropServices.Marshal.IsComObject(sheet1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(sheet1)
         End If
     End Sub
 
@@ -486,7 +486,7 @@ Partial Public NotInheritable Class ThisWorkbook
             shtCollection.Remove(oldIndex)
             ' Add with a Before index puts the new name back at the old position. With 8 entries
             ' and a rename at 6, removing leaves 7, and inserting before 6 restores position 6.
-            If oldIndex < shtCollection.Count Then
+            If oldIndex <= shtCollection.Count Then
                 shtCollection.Add(sheetName, , oldIndex)
             Else
                 shtCollection.Add(sheetName)
@@ -530,7 +530,7 @@ Partial Public NotInheritable Class ThisWorkbook
             End If
             SharedCommonClass.ShowOrHideMenuForm()
             SharedCommonClass.DeActivatedSheetName = ""
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(sheet1)
+            If System.Runtime.InteropServices.Marshal.IsComObject(sheet1) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(sheet1)
         End If
 
     End Sub

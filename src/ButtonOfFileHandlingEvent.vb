@@ -316,7 +316,7 @@ Friend Class ButtonOfFileHandlingEvent
         wordApp.Dispose()
 
         ' The raw COM object is released after the wrapper, so the Word process it holds can end.
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(COMApp)
+        If System.Runtime.InteropServices.Marshal.IsComObject(COMApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(COMApp)
     End Sub
 
     ''' <summary>PowerPoint ファイルを Pdf に変換</summary>
@@ -407,7 +407,7 @@ Friend Class ButtonOfFileHandlingEvent
         pptApp.Dispose()
         rngCpy.Dispose()
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(COMApp)
+        If System.Runtime.InteropServices.Marshal.IsComObject(COMApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(COMApp)
     End Sub
 
     ''' <summary>Pdf ファイルを Pdf に変換</summary>
