@@ -260,7 +260,7 @@ Namespace NetOffice.ExcelApi
 
         ''' <summary>Writes the book back as XML Spreadsheet 2003: sheets, values and merged areas.</summary>
         Public Sub Save()
-            Dim workbookX As New XElement(Ss + "Workbook", New XAttribute("xmlns", Ss.NamespaceName), New XAttribute(XNamespace.Xmlns + "ss", Ss.NamespaceName))
+            Dim workbookX As New XElement(Ss + "Workbook", New XAttribute(XNamespace.Xmlns + "ss", Ss.NamespaceName), New XAttribute("xmlns", Ss.NamespaceName))
             For Each sheet In SheetList
                 Dim cells = sheet.Values.Keys.Union(sheet.Merges.Select(Function(m) (m.Row1, m.Col1))).OrderBy(Function(k) k.Item1).ThenBy(Function(k) k.Item2)
                 Dim tableX As New XElement(Ss + "Table")
