@@ -50,7 +50,7 @@ Partial Class MenuOfEachSheetForm
         ' 
         ' MenuOfEachSheetForm
         ' 
-        ClientSize = New Size(126, 121)
+        ClientSize = New Size(126, 140)
         Controls.Add(Button1)
         Controls.Add(Button2)
         Controls.Add(FileButton)

@@ -7,6 +7,8 @@ Friend NotInheritable Class BoardRun
 
     Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "board-" & Guid.NewGuid().ToString("N"))
     Friend ReadOnly Excel As ExcelSession
+    Friend ReadOnly StartMessages As String
+    Private Shared ReadOnly Pending As New List(Of Timer)
 
     ''' <summary>edit changes the board file before the start; licence answers the licence dialog.</summary>
     Friend Sub New(Optional edit As Func(Of String, String) = Nothing, Optional licence As Action(Of LicenseForm) = Nothing)
@@ -18,6 +20,7 @@ Friend NotInheritable Class BoardRun
         SharedCommonClass.QuitForced = False
         Answer(Of LicenseForm)(If(licence, Sub(form) form.ButtonCancel.PerformClick()))
         Excel = New ExcelSession(BookFile, GetType(ThisWorkbook).Assembly)
+        StartMessages = Messages()
     End Sub
 
     Friend ReadOnly Property BookFile As String
@@ -54,8 +57,10 @@ Friend NotInheritable Class BoardRun
                 Dim form = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso (typeName Is Nothing OrElse f.GetType().Name = typeName))
                 If form Is Nothing Then Return
                 timer.Dispose()
+                Pending.Remove(timer)
                 action(form)
             End Sub
+        Pending.Add(timer)
         timer.Start()
     End Sub
 
@@ -63,9 +68,24 @@ Friend NotInheritable Class BoardRun
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) Controls(Of T)(c).Concat(If(TypeOf c Is T, {CType(c, T)}, {})))
     End Function
 
+    ''' <summary>Clicks a button of the each-sheet menu, as a user does.</summary>
+    Friend Sub Click(button As String)
+        CType(SharedCommonClass.InstMenuEach.Controls(button), Button).PerformClick()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        Pending.ForEach(Sub(timer) timer.Dispose())
+        Pending.Clear()
         SharedCommonClass.InstMenuEach?.Dispose()
         SharedCommonClass.InstMenuMake?.Dispose()
         SharedCommonClass.Batch = False
     End Sub
 End Class
+
+Friend Module ProcessExtensions
+    <Runtime.CompilerServices.Extension>
+    Friend Function WaitExitCode(process As Process) As Integer
+        process.WaitForExit()
+        Return process.ExitCode
+    End Function
+End Module

@@ -8,7 +8,7 @@ Public Class StartTests
                                                form.ButtonCancel.PerformClick()
                                            End Sub)
             Assert.Equal("ライセンスキーを入力してください", label)
-            Assert.Equal("[天気予報]と[PDF化]の設定は使用できません" & vbCrLf & "かんたんデジタル掲示板を開始します" & vbCrLf, run.Messages())
+            Assert.Equal("[天気予報]と[PDF化]の設定は使用できません" & vbCrLf & "かんたんデジタル掲示板を開始します" & vbCrLf, run.StartMessages)
             Assert.False(SharedCommonClass.LicenseOK)
             Assert.Equal({"使い方", "作成", "天気予報", "週間天気予報", "ブランク", "スライド1"},
                          Enumerable.Range(3, 6).Select(Function(r) run.Cell("H" & r, "作成")))
