@@ -287,7 +287,7 @@ Namespace NetOffice.ExcelApi
         Public Sub Close(Optional SaveChanges As Object = Nothing)
             Dim cancel As Boolean
             Customization?.RaiseBeforeClose(cancel)
-            If cancel OrElse Not App.Workbooks.List.Contains(Me) Then Return
+            If cancel Then Return
             If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) Then Save()
             App.Workbooks.List.Remove(Me)
             Customization?.Shutdown()
@@ -420,7 +420,6 @@ Namespace NetOffice.ExcelApi
         Public Sub Delete() Implements XlApp.Worksheet.Delete
             Book.Customization?.RaiseSheetBeforeDelete(Me)
             Dim index = Book.SheetList.IndexOf(Me)
-            If index < 0 Then Return
             Book.SheetList.RemoveAt(index)
             If Book.Active Is Me Then
                 Book.Active = Book.SheetList(Math.Min(index, Book.SheetList.Count - 1))

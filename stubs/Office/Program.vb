@@ -56,15 +56,7 @@ Public Class ExcelSession
                     Loop
                     AddSheet(New Excel.Worksheet(Book, "Sheet" & n), True)
                 Case "copy"
-                    Dim copied As New Excel.Worksheet(Book, sheet.Name & " (2)")
-                    For Each cell In sheet.Values
-                        copied.Values.Add(cell.Key, cell.Value)
-                    Next
-                    For Each cell In sheet.Colors
-                        copied.Colors.Add(cell.Key, cell.Value)
-                    Next
-                    copied.Merges.AddRange(sheet.Merges.Select(Function(m) New Excel.Range(copied, m.Row1, m.Col1, m.Row2, m.Col2)))
-                    AddSheet(copied, False)
+                    AddSheet(New Excel.Worksheet(Book, sheet.Name & " (2)"), False)
                 Case "delete"
                     sheet.Delete()
                 Case "show"
