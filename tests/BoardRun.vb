@@ -79,6 +79,7 @@ Friend NotInheritable Class BoardRun
         SharedCommonClass.InstMenuEach?.Dispose()
         SharedCommonClass.InstMenuMake?.Dispose()
         SharedCommonClass.Batch = False
+        Directory.Delete(Folder, True)
     End Sub
 End Class
 

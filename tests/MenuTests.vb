@@ -72,6 +72,7 @@ Public Class MenuTests
             GiveQpdf(run)
             run.Sheet("スライド1").Range("CD29").Value = "old.pdf"
             run.Sheet("スライド1").Range("CD29").Font.Color = RGB(255, 0, 0)
+            run.Sheet("スライド1").Range("CD6").Value = "ページ"
             Process.Start("qpdf", $"--empty --pages ""{PlaceholderPage(run)}"" ""{PlaceholderPage(run)}"" -- data/two.pdf").WaitForExit()
 
             Dim names = Attach(run, "sheets.xlsx", "Board.xml", "pages.docx", "slides.pptx", "two.pdf")
@@ -80,6 +81,7 @@ Public Class MenuTests
                             "slides.pptx_(Page_1).pdf", "slides.pptx_(Page_2).pdf", "slides.pptx_(Page_3).pdf", "two.pdf_(Page_1).pdf", "two.pdf_(Page_2).pdf"}
             Assert.Equal(expected.Concat({Nothing}), names)
             Assert.Equal(0.0, run.Sheet().Range("CD29").Font.Color)
+            Assert.Equal({"ページ", "ページ", "ページ"}, {run.Cell("CD6"), run.Cell("CD9"), run.Cell("CD30")})
             Assert.Equal(expected.OrderBy(Function(f) f, StringComparer.Ordinal), Directory.GetFiles(run.DataFolder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
             Assert.All(expected, Sub(f) Assert.Equal(0, Process.Start(New ProcessStartInfo("qpdf", $"--check ""{Path.Combine(run.DataFolder, f)}""") With {.UseShellExecute = False, .RedirectStandardOutput = True}).WaitExitCode()))
             Assert.Equal("", run.Messages())
