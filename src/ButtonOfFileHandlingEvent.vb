@@ -142,10 +142,7 @@ Friend Class ButtonOfFileHandlingEvent
         'コピー先のレンジオブジェクト取得
         Dim rngCpy As Range = CType(shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol)), Range)
 
-        ' The workbook opens in the same Excel instance as the board, so its window is minimized
-        ' right away.
-        Dim currentWb As Workbook = CType(MyApp.Workbooks.Open(filename:=fileName), Workbook)
-        MyApp.ActiveWindow.WindowState = XlWindowState.xlMinimized
+        Dim currentWb As Workbook = Nothing
 
         ' 総シート数取得
         Dim strPdfFile As String
@@ -153,11 +150,17 @@ Friend Class ButtonOfFileHandlingEvent
         Dim pdfCount As Integer = 0
 
         Try
+            ' The workbook opens in the same Excel instance as the board, so its window is minimized
+            ' right away. A workbook that cannot be opened is reported below like a failed export.
+            currentWb = CType(MyApp.Workbooks.Open(filename:=fileName), Workbook)
+            MyApp.ActiveWindow.WindowState = XlWindowState.xlMinimized
+
             With currentWb
-                allCount = .Sheets.Count
+                ' Chart sheets are not in Worksheets, so they are skipped too.
+                allCount = .Worksheets.Count
                 Dim sht As Worksheet = Nothing
                 For i As Integer = 1 To allCount
-                    sht = CType(.Sheets(i), Worksheet)
+                    sht = CType(.Worksheets(i), Worksheet)
                     With sht
                         ' Hidden sheets and sheets with no values and no shapes are skipped.
                         ' pdfCount counts only exported sheets, so page numbers have no gaps.
@@ -219,11 +222,11 @@ Friend Class ButtonOfFileHandlingEvent
 
         ' Alerts are off so Close does not stop on a save prompt for the page setup changed above.
         MyApp.DisplayAlerts = False
-        currentWb.Close()
+        If Not (currentWb Is Nothing) Then currentWb.Close()
         MyApp.DisplayAlerts = True
 
         rngCpy.Dispose()
-        currentWb.Dispose()
+        If Not (currentWb Is Nothing) Then currentWb.Dispose()
     End Sub
 
     ''' <summary>Word ファイルを Pdf に変換</summary>
@@ -307,8 +310,9 @@ Friend Class ButtonOfFileHandlingEvent
         End Try
 
         With wordApp
-            ' Closes without saving, then quits the instance this method started.
-            .ActiveDocument.Close(False)
+            ' Closes the document without saving if it was opened, then quits the instance this
+            ' method started.
+            If .Documents.Count > 0 Then .ActiveDocument.Close(False)
             .Quit()
         End With
 
@@ -356,13 +360,15 @@ Friend Class ButtonOfFileHandlingEvent
             .WindowState = PpWindowState.ppWindowMinimized
             .Visible = NetOffice.OfficeApi.Enums.MsoTriState.msoTrue
         End With
-        Dim pptx = pptApp.Presentations.Open(fileName)
-        pptApp.ActiveWindow.WindowState = PpWindowState.ppWindowMinimized
+        Dim pptx As NetOffice.PowerPointApi.Presentation = Nothing
 
         Dim strPdfFile As String
         Dim allCount As Integer
         Dim pdfCount As Integer
         Try
+            ' A presentation that cannot be opened is reported below like a failed export.
+            pptx = pptApp.Presentations.Open(fileName)
+            pptApp.ActiveWindow.WindowState = PpWindowState.ppWindowMinimized
             With pptx
                 allCount = .Slides.Count
                 For pdfCount = 1 To allCount
@@ -396,14 +402,16 @@ Friend Class ButtonOfFileHandlingEvent
                        "このため、図データは作成されません。", MessageBoxButtons.OK, "Info", MessageBoxIcon.Exclamation)
         End Try
 
-        With pptx
-            ' Marking the file as saved lets Close run without a save prompt.
-            .Saved = NetOffice.OfficeApi.Enums.MsoTriState.msoTrue
-            .Close()
-        End With
+        If Not (pptx Is Nothing) Then
+            With pptx
+                ' Marking the file as saved lets Close run without a save prompt.
+                .Saved = NetOffice.OfficeApi.Enums.MsoTriState.msoTrue
+                .Close()
+            End With
+        End If
         pptApp.Quit()
 
-        pptx.Dispose()
+        If Not (pptx Is Nothing) Then pptx.Dispose()
         pptApp.Dispose()
         rngCpy.Dispose()
 

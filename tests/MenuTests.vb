@@ -100,15 +100,18 @@ Public Class MenuTests
     Public Sub FilesThatCannotBeTurnedIntoPdfAreReportedAndTheRestGoOn()
         File.WriteAllText(Path.Combine("data", "broken.docx"), "not a document")
         File.WriteAllText(Path.Combine("data", "broken.xlsx"), "not a workbook")
+        File.WriteAllText(Path.Combine("data", "broken.pptx"), "not a presentation")
         File.Copy(Path.Combine("data", "pages.docx"), Path.Combine("data", "scan.pdf"), True)
         Using run As New BoardRun()
             SharedCommonClass.LicenseOK = True
-            Dim names = Attach(run, "broken.docx", "scan.pdf", "broken.xlsx", "pages.docx")
+            Dim names = Attach(run, "broken.docx", "scan.pdf", "broken.xlsx", "broken.pptx", "pages.docx")
             Dim dataFolder = Path.GetFullPath("data")
             Assert.Equal("[" & dataFolder & "/broken.docx] のPDF変換ができませんでした。" & vbCrLf & "このため、図データは作成されません。" & vbCrLf &
                          "Dataフォルダー下のbinフォルダーに qpdf.exe がありません" & vbCrLf & "このため、[" & dataFolder & "/scan.pdf] のデータは作成されません。" & vbCrLf &
-                         "[" & dataFolder & "/broken.xlsx] のPDF変換ができませんでした。" & vbCrLf & "このため、図データは作成されません。" & vbCrLf, run.Messages())
+                         "[" & dataFolder & "/broken.xlsx] のPDF変換ができませんでした。" & vbCrLf & "このため、図データは作成されません。" & vbCrLf &
+                         "[" & dataFolder & "/broken.pptx] のPDF変換ができませんでした。" & vbCrLf & "このため、図データは作成されません。" & vbCrLf, run.Messages())
             Assert.Equal({"pages.docx_(Page_1).pdf", "pages.docx_(Page_2).pdf", Nothing}, names.Take(3))
+            Assert.True(run.Sheet().IsProtected)
 
             ' With qpdf, a file it cannot count pages of gives no rows either.
             GiveQpdf(run)

@@ -147,7 +147,7 @@ Namespace NetOffice.ExcelApi
             End Get
         End Property
 
-        ''' <summary>Opens .xml (XML Spreadsheet 2003) and .xlsx; the file is read when its sheets are first asked for.</summary>
+        ''' <summary>Opens .xml (XML Spreadsheet 2003) and .xlsx; a file it cannot read throws.</summary>
         Public Function Open(filename As String) As Workbook
             Dim book As New Workbook(App, filename)
             List.Add(book)
@@ -162,7 +162,8 @@ Namespace NetOffice.ExcelApi
         Friend ReadOnly App As Application
         Friend Customization As Microsoft.Office.Tools.Excel.WorkbookBase
         Private ReadOnly File As String
-        Private Loaded As List(Of Worksheet)
+        ''' <summary>Every sheet in tab order: a Worksheet, or a Chart for a chart sheet.</summary>
+        Friend ReadOnly Tabs As List(Of Object)
         Friend Active As Worksheet
 
         Public Property Saved As Boolean = True
@@ -170,6 +171,8 @@ Namespace NetOffice.ExcelApi
         Friend Sub New(app As Application, file As String)
             Me.App = app
             Me.File = IO.Path.GetFullPath(file)
+            Tabs = If(file.EndsWith(".xml", StringComparison.OrdinalIgnoreCase), LoadXml(), LoadXlsx())
+            Active = SheetList.First()
         End Sub
 
         Public ReadOnly Property Name As String
@@ -186,34 +189,30 @@ Namespace NetOffice.ExcelApi
 
         Friend ReadOnly Property SheetList As List(Of Worksheet)
             Get
-                If Loaded Is Nothing Then
-                    Loaded = If(File.EndsWith(".xml", StringComparison.OrdinalIgnoreCase), LoadXml(), LoadXlsx())
-                    Active = Loaded.First()
-                End If
-                Return Loaded
+                Return Tabs.OfType(Of Worksheet)().ToList()
             End Get
         End Property
 
         Public ReadOnly Property Sheets As Sheets
             Get
-                Return New Sheets(Me)
+                Return New Sheets(Tabs)
             End Get
         End Property
 
         Public ReadOnly Property Worksheets As Sheets
             Get
-                Return Sheets
+                Return New Sheets(SheetList.Cast(Of Object)().ToList())
             End Get
         End Property
 
         Public ReadOnly Property ActiveSheet As Worksheet
             Get
-                Return If(SheetList IsNot Nothing, Active, Nothing)
+                Return Active
             End Get
         End Property
 
-        Private Function LoadXml() As List(Of Worksheet)
-            Dim result As New List(Of Worksheet)
+        Private Function LoadXml() As List(Of Object)
+            Dim result As New List(Of Object)
             For Each sheetX In XDocument.Load(File).Root.Elements(Ss + "Worksheet")
                 Dim sheet As New Worksheet(Me, sheetX.Attribute(Ss + "Name").Value)
                 Dim rowNo = 0
@@ -234,14 +233,18 @@ Namespace NetOffice.ExcelApi
             Return result
         End Function
 
-        Private Function LoadXlsx() As List(Of Worksheet)
-            Dim result As New List(Of Worksheet)
+        Private Function LoadXlsx() As List(Of Object)
+            Dim result As New List(Of Object)
             Using document = SpreadsheetDocument.Open(File, False)
                 Dim bookPart = document.WorkbookPart
                 Dim strings = bookPart.SharedStringTablePart?.SharedStringTable.ChildElements.Select(Function(s) s.InnerText).ToList()
                 For Each sheetX In bookPart.Workbook.Sheets.Elements(Of DocumentFormat.OpenXml.Spreadsheet.Sheet)()
+                    Dim part = TryCast(bookPart.GetPartById(sheetX.Id), WorksheetPart)
+                    If part Is Nothing Then
+                        result.Add(New Chart With {.Name = sheetX.Name})
+                        Continue For
+                    End If
                     Dim sheet As New Worksheet(Me, sheetX.Name) With {.Visible = sheetX.State Is Nothing OrElse sheetX.State.InnerText = "visible"}
-                    Dim part = CType(bookPart.GetPartById(sheetX.Id), WorksheetPart)
                     For Each cellX In part.Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Cell)()
                         Dim value = If(cellX.CellValue?.Text, cellX.InnerText)
                         If cellX.DataType?.InnerText = "s" Then value = strings(CInt(value))
@@ -298,30 +301,30 @@ Namespace NetOffice.ExcelApi
         Inherits COMObject
         Implements IEnumerable
 
-        Private ReadOnly Book As Workbook
+        Private ReadOnly List As List(Of Object)
 
-        Friend Sub New(book As Workbook)
-            Me.Book = book
+        Friend Sub New(list As List(Of Object))
+            Me.List = list
         End Sub
 
         Public ReadOnly Property Count As Integer
             Get
-                Return Book.SheetList.Count
+                Return List.Count
             End Get
         End Property
 
         ''' <summary>A sheet by name or by 1-based number; a missing one throws.</summary>
-        Default Public ReadOnly Property Item(index As Object) As Worksheet
+        Default Public ReadOnly Property Item(index As Object) As Object
             Get
                 If TypeOf index Is String Then
-                    Return Book.SheetList.First(Function(s) String.Equals(s.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
+                    Return List.First(Function(s) String.Equals(s.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
                 End If
-                Return Book.SheetList(CInt(index) - 1)
+                Return List(CInt(index) - 1)
             End Get
         End Property
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Book.SheetList.ToList().GetEnumerator()
+            Return List.ToList().GetEnumerator()
         End Function
     End Class
 
@@ -419,10 +422,10 @@ Namespace NetOffice.ExcelApi
         ''' <summary>Raises SheetBeforeDelete, removes the sheet and activates the next one.</summary>
         Public Sub Delete() Implements XlApp.Worksheet.Delete
             Book.Customization?.RaiseSheetBeforeDelete(Me)
-            Dim index = Book.SheetList.IndexOf(Me)
-            Book.SheetList.RemoveAt(index)
+            Dim index = Book.Tabs.IndexOf(Me)
+            Book.Tabs.RemoveAt(index)
             If Book.Active Is Me Then
-                Book.Active = Book.SheetList(Math.Min(index, Book.SheetList.Count - 1))
+                Book.Active = Book.Tabs(Math.Min(index, Book.Tabs.Count - 1))
                 Book.Customization?.RaiseSheetActivate(Book.Active)
             End If
         End Sub
@@ -432,6 +435,12 @@ Namespace NetOffice.ExcelApi
                                        Optional IncludeDocProperties As Boolean = True, Optional OpenAfterPublish As Boolean = False)
             PlaceholderPdf.Write(Filename)
         End Sub
+    End Class
+
+    Public Class Chart
+        Inherits COMObject
+
+        Public Property Name As String
     End Class
 
     Public Class PageSetup

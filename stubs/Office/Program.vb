@@ -75,7 +75,7 @@ Public Class ExcelSession
     Private Sub AddSheet(added As Excel.Worksheet, isNew As Boolean)
         Dim old = Book.ActiveSheet
         Book.Customization?.RaiseSheetDeactivate(old)
-        Book.SheetList.Insert(Book.SheetList.IndexOf(old) + 1, added)
+        Book.Tabs.Insert(Book.Tabs.IndexOf(old) + 1, added)
         Book.Active = added
         If isNew Then Book.Customization?.RaiseNewSheet(added)
         If Book.SheetList.Contains(added) Then Book.Customization?.RaiseSheetActivate(added)

@@ -1,6 +1,7 @@
 ' Stand-in for NetOffice's Word and PowerPoint APIs (NetOffice.WordApi, NetOffice.PowerPointApi):
-' a document is read with DocumentFormat.OpenXml when its pages are counted (Word: explicit page
-' breaks plus one; PowerPoint: slides), and each export writes a one-page placeholder PDF.
+' a document is read with DocumentFormat.OpenXml when it is opened, and one it cannot read throws; its
+' pages are counted then (Word: explicit page breaks plus one; PowerPoint: slides), and each export
+' writes a one-page placeholder PDF.
 Imports DocumentFormat.OpenXml.Packaging
 Imports NetOffice.OfficeApi.Enums
 Imports NetOffice.PowerPointApi.Enums
@@ -62,8 +63,17 @@ Namespace NetOffice.WordApi
             Me.App = app
         End Sub
 
+        Public ReadOnly Property Count As Integer
+            Get
+                Return If(App.ActiveDocument Is Nothing, 0, 1)
+            End Get
+        End Property
+
         Public Function Open(FileName As Object, Optional ConfirmConversions As Object = Nothing, Optional [ReadOnly] As Object = Nothing) As Document
-            App.ActiveDocument = New Document(CStr(FileName))
+            Using file = WordprocessingDocument.Open(CStr(FileName), False)
+                App.ActiveDocument = New Document(file.MainDocumentPart.Document.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Break)().
+                    Count(Function(b) b.Type?.InnerText = "page") + 1)
+            End Using
             Return App.ActiveDocument
         End Function
     End Class
@@ -71,10 +81,10 @@ Namespace NetOffice.WordApi
     Public Class Document
         Inherits COMObject
 
-        Friend ReadOnly File As String
+        Friend ReadOnly Pages As Integer
 
-        Friend Sub New(file As String)
-            Me.File = file
+        Friend Sub New(pages As Integer)
+            Me.Pages = pages
         End Sub
 
         Public Function Range() As Range
@@ -103,10 +113,7 @@ Namespace NetOffice.WordApi
         End Sub
 
         Public Function Information([Type] As WdInformation) As Object
-            Using file = WordprocessingDocument.Open(Document.File, False)
-                Return file.MainDocumentPart.Document.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Break)().
-                    Count(Function(b) b.Type?.InnerText = "page") + 1
-            End Using
+            Return Document.Pages
         End Function
     End Class
 End Namespace
@@ -151,29 +158,18 @@ Namespace NetOffice.PowerPointApi
         Inherits COMObject
 
         Public Function Open(FileName As String) As Presentation
-            Return New Presentation(FileName)
+            Using document = PresentationDocument.Open(FileName, False)
+                Return New Presentation With {.Slides = New Slides With {.Count = document.PresentationPart.SlideParts.Count()}}
+            End Using
         End Function
     End Class
 
     Public Class Presentation
         Inherits COMObject
 
-        Private ReadOnly File As String
-
         Public Property Saved As MsoTriState
+        Public Property Slides As Slides
         Public ReadOnly Property PrintOptions As New PrintOptions
-
-        Friend Sub New(file As String)
-            Me.File = file
-        End Sub
-
-        Public ReadOnly Property Slides As Slides
-            Get
-                Using document = PresentationDocument.Open(File, False)
-                    Return New Slides With {.Count = document.PresentationPart.SlideParts.Count()}
-                End Using
-            End Get
-        End Property
 
         Public Sub ExportAsFixedFormat(Path As String, FixedFormatType As PpFixedFormatType, Optional Intent As Object = Nothing,
                                        Optional FrameSlides As Object = Nothing, Optional HandoutOrder As Object = Nothing,
