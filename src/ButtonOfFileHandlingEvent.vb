@@ -441,10 +441,17 @@ Friend Class ButtonOfFileHandlingEvent
 
         ' PDFファイル配下にコピー
         Dim destinationPath As String = System.IO.Path.Combine(dataPath, pdfName)
-        ' The PDF is copied into the data folder under its own name first. When the source already
-        ' is that path, the copy is skipped, since a file cannot be copied onto itself.
+        ' The PDF is copied into the data folder under its own name first, and the copy is deleted at
+        ' the end. When the source already is that path, the copy is skipped, since a file cannot be
+        ' copied onto itself, and the user's file is kept.
         If destinationPath <> fileName Then
-            FileCopy(fileName, destinationPath)
+            Try
+                FileCopy(fileName, destinationPath)
+            Catch ex As Exception
+                MessageOut("[" & fileName & "] のPDF変換ができませんでした。" & vbCrLf &
+                           "このため、図データは作成されません。", MessageBoxButtons.OK, "Info", MessageBoxIcon.Exclamation)
+                Exit Sub
+            End Try
         End If
 
         ' コピー先のレンジオブジェクト取得
@@ -486,7 +493,7 @@ Friend Class ButtonOfFileHandlingEvent
                 shtCur.Cells(maxRow, PdfCol).Value = strPdfFile
             Next
         End If
-        Kill(destinationPath)
+        If destinationPath <> fileName Then Kill(destinationPath)
         If Not (rngCpy Is Nothing) Then
             rngCpy.Dispose()
         End If
@@ -526,10 +533,10 @@ Friend Class ButtonOfFileHandlingEvent
             }
             Using proc = Process.Start(psi)
                 proc.WaitForExit()
+                ' qpdf exits with 0 on success, with 3 when it wrote the page with warnings, and with 2
+                ' on errors.
+                Return proc.ExitCode = 0 OrElse proc.ExitCode = 3
             End Using
-            ' False comes only from an exception while starting or waiting. A nonzero qpdf exit
-            ' code still returns True.
-            Return True
         Catch ex As Exception
             Return False
         End Try

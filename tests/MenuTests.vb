@@ -113,12 +113,16 @@ Public Class MenuTests
             Assert.Equal({"pages.docx_(Page_1).pdf", "pages.docx_(Page_2).pdf", Nothing}, names.Take(3))
             Assert.True(run.Sheet().IsProtected)
 
-            ' With qpdf, a file it cannot count pages of gives no rows either.
+            ' With qpdf, a file it cannot count pages of gives no rows either; a PDF picked from the
+            ' Data folder itself is split and kept.
             GiveQpdf(run)
-            names = Attach(run, "scan.pdf")
+            Dim own = Path.Combine(run.DataFolder, "own.pdf")
+            File.Copy(PlaceholderPage(run), own)
+            names = Attach(run, "scan.pdf", own)
             Assert.StartsWith("[" & dataFolder & "/scan.pdf] のPDF化で構成ページ数の取得に失敗しました。", run.Messages())
-            Assert.Null(names(0))
+            Assert.Equal({"own.pdf_(Page_1).pdf", Nothing}, names.Take(2))
             Assert.False(File.Exists(Path.Combine(run.DataFolder, "scan.pdf")))
+            Assert.True(File.Exists(own))
         End Using
     End Sub
 
