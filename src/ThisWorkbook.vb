@@ -139,7 +139,7 @@ Partial Public NotInheritable Class ThisWorkbook
     ''' so both lists must stay aligned.
     ''' </summary>
     Private Function SetSheetNameCollection(ByRef shtCollection As Collection) As Integer
-        For n = 1 To 5
+        For n = 1 To SharedCommonClass.NfixSheets
             Select Case n
                 Case 1
                     Dim sheetName As String = SharedCommonClass.ShtUsage
@@ -338,9 +338,7 @@ Partial Public NotInheritable Class ThisWorkbook
                 SharedCommonClass.RegionTable(m - 1).Jurisdiction = netSheet1.Cells(SharedCommonClass.ShtDispStRow + m - 1, SharedCommonClass.RegionStCol + 1).Value
                 SharedCommonClass.RegionTable(m - 1).NumPref = strCount
 
-                ' This reads row m + 2, not ShtDispStRow + m - 1. The two agree only when
-                ' ShtDispStRow is 3.
-                cellText = netSheet1.Cells(m + 2, SharedCommonClass.RegionStCol + 3).Value
+                cellText = netSheet1.Cells(SharedCommonClass.ShtDispStRow + m - 1, SharedCommonClass.RegionStCol + 3).Value
                 strs = Split(cellText, "　")
                 SharedCommonClass.RegionTable(m - 1).LMO = strs
             Next
@@ -570,12 +568,11 @@ Partial Public NotInheritable Class ThisWorkbook
             If DeleteNoCheck Then Exit Sub
 
             Dim sheetName As String = CType(Sh, Microsoft.Office.Interop.Excel.Worksheet).Name
-            ' True for any of the five fixed sheets.
-            If Not ((sheetName <> SharedCommonClass.ShtUsage) AndAlso
-                    (sheetName <> SharedCommonClass.ShtMake) AndAlso
-                    (sheetName <> SharedCommonClass.ShtWeather) AndAlso
-                    (sheetName <> SharedCommonClass.ShtWeekly)) OrElse
-                    sheetName = SharedCommonClass.ShtBlank Then
+            If (sheetName = SharedCommonClass.ShtUsage) OrElse
+                    (sheetName = SharedCommonClass.ShtMake) OrElse
+                    (sheetName = SharedCommonClass.ShtWeather) OrElse
+                    (sheetName = SharedCommonClass.ShtWeekly) OrElse
+                    (sheetName = SharedCommonClass.ShtBlank) Then
                 SharedCommonClass.MessageOut("本システムの削除禁止シートを削除したため終了します。",
                                              Windows.Forms.MessageBoxButtons.OK, "Error", MessageBoxIcon.Exclamation)
                 ' The deletion cannot be cancelled from this event, so the session is ended.
@@ -719,10 +716,10 @@ Partial Public NotInheritable Class ThisWorkbook
 
         Dim netSheet1 As NetOffice.ExcelApi.Worksheet
 
-        Dim sheetName As String = SharedCommonClass.MyBook.Path & SharedCommonClass.SubDirData & "\*_(Page_*).pdf"
+        Dim sheetName As String
         Try
             ' Kill throws when no file matches the wildcard, and that case is ignored.
-            Kill(sheetName)
+            Kill(SharedCommonClass.MyBook.Path & SharedCommonClass.SubDirData & "\*_(Page_*).pdf")
         Catch ex As Exception
 
         End Try
@@ -738,7 +735,7 @@ Partial Public NotInheritable Class ThisWorkbook
                 With netSheet1
                     lastRow = .Cells(SharedCommonClass.MaxRows, SharedCommonClass.PdfCol).End(XlDirection.xlUp).Row
                     ' Sheets whose last filled PdfCol row is above PdfRow are left alone.
-                    If Not (lastRow < SharedCommonClass.PdfRow) Then
+                    If lastRow >= SharedCommonClass.PdfRow Then
 
                         SharedCommonClass.UnprotectSheet(sheetName, "")
                         For rowNo As Integer = SharedCommonClass.PdfRow To lastRow Step SharedCommonClass.PdfStep
@@ -818,10 +815,6 @@ Partial Public NotInheritable Class ThisWorkbook
             Dim reply As DialogResult
             reply = .ShowDialog()
             If reply = DialogResult.OK Then
-
-                Dim index1 As Integer = .Area1.SelectedIndex
-                Dim index2 As Integer = .Station1.SelectedIndex
-                Dim index3 As Integer = .Station2.SelectedIndex
 
                 prefName = .PrefText.SelectedItem
                 area1 = .Area1.SelectedItem
