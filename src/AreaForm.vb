@@ -39,7 +39,7 @@ Friend Class AreaForm
         Dim urlW(1) As String '気象庁が発表する週間天気予報のURL（url[0]はデフォルト）
         Dim UrlT2(0) As String
         Dim UrlW2(0) As String
-        Dim HnpT As XmlDocument = Nothing
+        Dim XmlT As XmlDocument = Nothing
         Dim XmlW As XmlDocument = Nothing
 
         Dim Errflag As Integer
@@ -63,16 +63,16 @@ Friend Class AreaForm
             SharedCommonClass.MessageOut("インターネットからデータを取得できません。" & vbCrLf & "キャンセルボタンをクリックし終了してください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Warning)
             Exit Sub
         End If
-        bfc.XmlLoad(UrlT(0), HnpT, SharedCommonClass.XmlNamSpcT)
+        bfc.XmlLoad(UrlT(0), XmlT, SharedCommonClass.XmlNamSpcT)
         bfc.XmlLoad(urlW(0), XmlW, SharedCommonClass.XmlNamSpcW)
         '天気予報を読み込めなかったときはメッセージ
-        If HnpT Is Nothing Or XmlW Is Nothing Then
+        If XmlT Is Nothing Or XmlW Is Nothing Then
             SharedCommonClass.MessageOut("データを取得できません。" & vbCrLf & "キャンセルボタンをクリックし終了してください。", MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Warning)
             Exit Sub
         End If
 
         'XMLの中身をアレイ変数にセット
-        bfc.WeatherArray(HnpT, XmlW, ArrayArea1, ArrayStation1, ArrayStation2)
+        bfc.WeatherArray(XmlT, XmlW, ArrayArea1, ArrayStation1, ArrayStation2)
 
         '都道府県選択コンボボックスを消す・使用不可
         PrefText.Enabled = False
@@ -139,8 +139,7 @@ Friend Class AreaForm
 
     Private Sub PrefFormCancel_Click(sender As Object, e As EventArgs) Handles PrefFormCancel.Click
 
-        Dim Frm As Form = Me
-        SharedFormArrangementClass.HideFormWithoutFlicker(Frm)
+        SharedFormArrangementClass.HideFormWithoutFlicker(Me)
 
     End Sub
 
@@ -184,15 +183,13 @@ Friend Class AreaForm
 
     Private Sub AreaFormOK_Click(sender As Object, e As EventArgs) Handles AreaFormOK.Click
 
-        Dim Frm As Form = Me
-        SharedFormArrangementClass.HideFormWithoutFlicker(Frm)
+        SharedFormArrangementClass.HideFormWithoutFlicker(Me)
 
     End Sub
 
     Private Sub AreaFormCancel_Click(sender As Object, e As EventArgs) Handles AreaFormCancel.Click
 
-        Dim Frm As Form = Me
-        SharedFormArrangementClass.HideFormWithoutFlicker(Frm)
+        SharedFormArrangementClass.HideFormWithoutFlicker(Me)
 
     End Sub
 
