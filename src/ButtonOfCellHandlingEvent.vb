@@ -18,22 +18,19 @@ Friend Class ButtonOfCellHandlingEvent
     ''' </summary>
     Friend ReadOnly Property IX As Integer
         Get
-            Dim strWsName As String
-            strWsName = myCtrl.Name
-            strWsName = Replace(strWsName, "Button", "")
+            Dim strNumber As String
+            strNumber = myCtrl.Name
+            strNumber = Replace(strNumber, "Button", "")
             IX = 0
-            If strWsName = "" Then Exit Property
-            If IsNumeric(strWsName) Then IX = CInt(strWsName)
+            If strNumber = "" Then Exit Property
+            If IsNumeric(strNumber) Then IX = CInt(strNumber)
         End Get
     End Property
 
     Private Sub MenuButton_Click(sender As Object, e As EventArgs) Handles MenuButton.Click
-        Dim intGenre As Integer
-
         If CheckIfCellEdited() Then Exit Sub
 
-        intGenre = IX
-        Select Case intGenre
+        Select Case IX
             Case 1
                 Call MergeCells()
             Case 2
