@@ -37,7 +37,7 @@ Friend Class ButtonOfFileHandlingEvent
     Private Sub SetFileName()
 
         ' 現在のシートを取得
-        Dim shtCur As Worksheet = CType(MyBook.ActiveSheet, Worksheet)
+        Dim shtCur As Worksheet = MyBook.ActiveSheet
 
         ' These sheets never take attachments.
         Select Case shtCur.Name
@@ -50,13 +50,12 @@ Friend Class ButtonOfFileHandlingEvent
         ' when the dialog is cancelled.
         UnprotectSheet(shtCur.Name, "") ' シートの保護を解除（設定されていた場合）
 
-        Dim dataPath As String = MyBook.Path
         Dim maxRow As Integer
 
         'Dataディレクトリの作成
-        Dim filePDF As String = dataPath & SubDirData
+        Dim dataPath As String = MyBook.Path & SubDirData
         ' MkDir creates only the last folder level, so MyBook.Path must already exist.
-        If Dir(filePDF, vbDirectory) = "" Then MkDir(filePDF)
+        If Dir(dataPath, vbDirectory) = "" Then MkDir(dataPath)
 
         '複数ファイル選択ダイアログ作成
         Dim cfd As New OpenFileDialog With {
@@ -67,13 +66,12 @@ Friend Class ButtonOfFileHandlingEvent
                     }
 
         'ダイアログが「OK」だったか
-        Dim index As Integer = 0
         If cfd.ShowDialog() = DialogResult.OK Then
 
             ' 必要データの集約する行コピー元のデータ範囲取得
-            maxRow = CInt(shtCur _
+            maxRow = shtCur _
                .Cells(MaxRows, PdfCol) _
-               .End(XlDirection.xlUp).Row)
+               .End(XlDirection.xlUp).Row
 
             ' Old entries are cleared at every PdfStep row from PdfRow down to the last filled
             ' cell, and their font is reset to black. The template rows themselves are kept.
@@ -90,35 +88,32 @@ Friend Class ButtonOfFileHandlingEvent
             ' files.
             maxRow = PdfRow - PdfStep
 
-            For Each strFile As String In cfd.FileNames
-                Dim fileName As String = strFile
-                Dim pdfName As String = System.IO.Path.GetFileName(fileName)
+            For Each fileName As String In cfd.FileNames
+                Dim fileShort As String = System.IO.Path.GetFileName(fileName)
                 ' Excel cannot have two open workbooks with the same name, so a file named like
                 ' the data book is skipped and takes no row.
-                If pdfName = MyBook.Name Then
+                If fileShort = MyBook.Name Then
                     Continue For    'データブック自身と同名なら添付しない
                 End If
-                index += 1
 
                 ' Data作成、ファイル添付
-                Dim fileShort As String = pdfName
                 ' fileShort keeps its extension, so page files are named like
                 ' "a.xlsx_(Page_1).pdf". This keeps "a.docx" and "a.pptx" from writing to the same
                 ' names.
-                Dim dotPos As Integer = InStrRev(pdfName, ".")
+                Dim dotPos As Integer = InStrRev(fileShort, ".")
                 If dotPos > 0 Then
                     ' Only the first three letters of the extension are compared, so "xlsx",
                     ' "xlsm", "docx" and "pptx" all match. Files with no dot or another extension
                     ' are skipped without a message.
-                    Select Case LCase(Mid(pdfName, dotPos + 1, 3))
+                    Select Case LCase(Mid(fileShort, dotPos + 1, 3))
                         Case "xls"
-                            Excel2Pdf(fileName, filePDF, fileShort, shtCur, maxRow)
+                            Excel2Pdf(fileName, dataPath, fileShort, shtCur, maxRow)
                         Case "doc"
-                            Word2Pdf(fileName, filePDF, fileShort, shtCur, maxRow)
+                            Word2Pdf(fileName, dataPath, fileShort, shtCur, maxRow)
                         Case "ppt"
-                            Ppt2Pdf(fileName, filePDF, fileShort, shtCur, maxRow)
+                            Ppt2Pdf(fileName, dataPath, fileShort, shtCur, maxRow)
                         Case "pdf"
-                            Pdf2Pdf(fileName, filePDF, fileShort, shtCur, maxRow)
+                            Pdf2Pdf(fileName, dataPath, fileShort, shtCur, maxRow)
                     End Select
                 End If
             Next
@@ -140,7 +135,7 @@ Friend Class ButtonOfFileHandlingEvent
             ByRef maxRow As Integer)
 
         'コピー先のレンジオブジェクト取得
-        Dim rngCpy As Range = CType(shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol)), Range)
+        Dim rngCpy As Range = shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol))
 
         Dim currentWb As Workbook = Nothing
 
@@ -152,7 +147,7 @@ Friend Class ButtonOfFileHandlingEvent
         Try
             ' The workbook opens in the same Excel instance as the board, so its window is minimized
             ' right away. A workbook that cannot be opened is reported below like a failed export.
-            currentWb = CType(MyApp.Workbooks.Open(filename:=fileName), Workbook)
+            currentWb = MyApp.Workbooks.Open(filename:=fileName)
             MyApp.ActiveWindow.WindowState = XlWindowState.xlMinimized
 
             With currentWb
@@ -160,7 +155,7 @@ Friend Class ButtonOfFileHandlingEvent
                 allCount = .Worksheets.Count
                 Dim sht As Worksheet = Nothing
                 For i As Integer = 1 To allCount
-                    sht = CType(.Worksheets(i), Worksheet)
+                    sht = .Worksheets(i)
                     With sht
                         ' Hidden sheets and sheets with no values and no shapes are skipped.
                         ' pdfCount counts only exported sheets, so page numbers have no gaps.
@@ -258,7 +253,7 @@ Friend Class ButtonOfFileHandlingEvent
         End Try
 
         'コピー先のレンジオブジェクト取得
-        Dim rngCpy As Range = CType(shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol)), Range)
+        Dim rngCpy As Range = shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol))
 
         ' アクティブウインドウを非表示にしてブックを開く
         Dim strPdfFile As String
@@ -353,7 +348,7 @@ Friend Class ButtonOfFileHandlingEvent
         End Try
 
         'コピー先のレンジオブジェクト取得
-        Dim rngCpy As Range = CType(shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol)), Range)
+        Dim rngCpy As Range = shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol))
 
         ' アクティブウインドウを非表示にしてブックを開く
         With pptApp
@@ -455,7 +450,7 @@ Friend Class ButtonOfFileHandlingEvent
         End If
 
         ' コピー先のレンジオブジェクト取得
-        Dim rngCpy As Range = CType(shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol)), Range)
+        Dim rngCpy As Range = shtCur.Range(shtCur.Cells(PdfRow, PdfCol), shtCur.Cells(PdfRow + PdfStep - 1, PdfCol))
 
         ' PDF に変換
         Dim arguments As String
