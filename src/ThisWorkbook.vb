@@ -541,9 +541,7 @@ Partial Public NotInheritable Class ThisWorkbook
             Application.Quit()
         Else
             If SharedCommonClass.MyApp.ActiveWorkbook.Name <> SharedCommonClass.MyBook.Name Then Exit Sub
-            Dim msg As String
-            msg = "シートタブ右側の＋ボタンクリックなど手動操作によるシート追加/挿入はできません。"
-            SharedCommonClass.MessageOut(msg,
+            SharedCommonClass.MessageOut("シートタブ右側の＋ボタンクリックなど手動操作によるシート追加/挿入はできません。",
                                          Windows.Forms.MessageBoxButtons.OK, "Confirm", MessageBoxIcon.Exclamation)
 
             With SharedCommonClass.MyApp
@@ -557,7 +555,7 @@ Partial Public NotInheritable Class ThisWorkbook
         End If
     End Sub
 
-    Private Sub Workbook_SheetBeforeDelete(Sh As Object) Handles Me.SheetBeforeDelete
+    Private Sub ThisWorkbook_SheetBeforeDelete(Sh As Object) Handles Me.SheetBeforeDelete
         If SharedCommonClass.MyApp Is Nothing Then
             Application.Quit()
         Else
@@ -887,8 +885,8 @@ Partial Public NotInheritable Class ThisWorkbook
     End Sub
 
     Private Sub EmbedPdf(rowNo As Integer, colNo As Integer)
-        Dim path1 As String = SharedCommonClass.MyBook.Path
-        Dim dirNew As String = path1 & SharedCommonClass.SubDirData
+        Dim dirRoot As String = SharedCommonClass.MyBook.Path
+        Dim dirNew As String = dirRoot & SharedCommonClass.SubDirData
         If Dir(dirNew, FileAttribute.Directory) = "" Then
             MkDir(dirNew)
         End If
